@@ -184,6 +184,7 @@ Namespace DataLayer
                     DocumentInfo.ID = Id
 
                     Me.InsertDocumentFileToDb(DocumentInfo)
+                    Return Id
 
                 Else
                     Throw New Exception("No recibí los parámetros para realizar esta operación.")

@@ -42,10 +42,7 @@ Namespace EntityObjects
 		End Property
 		Public Class FieldName
 			Public Const Id As String = "num_doc"
-			''' <summary>
-			''' The column name "DirectorioEntra" is shorter than the property name.
-			''' </summary>
-			Public Const DirectorioEntrada As String = "DirectorioEntra"
+			Public Const DirectorioEntrada As String = "DirectorioEntrada"
 			Public Const FileExtension As String = "FileExtension"
 		End Class
 	End Class
