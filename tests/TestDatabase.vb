@@ -8,9 +8,11 @@ Public Class TestDatabase
 
     Public ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "validanet-" & Guid.NewGuid().ToString("N"))
 
+    Public ReadOnly Property SystemConnection As String = "Data Source=" & IO.Path.Combine(Folder, "system.db")
+
     Public Sub New()
         IO.Directory.CreateDirectory(Folder)
-        CONFIG.SystemConnectionString = "Data Source=" & IO.Path.Combine(Folder, "system.db")
+        CONFIG.SystemConnectionString = SystemConnection
         CONFIG.EstuderConnectionString = "Data Source=" & IO.Path.Combine(Folder, "estuder.db")
         gUsuario.Login = "tester"
         LORVAVEX.PROCNASA.DataAccess.SqlHelper.CHKConnections = Nothing
