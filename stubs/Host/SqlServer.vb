@@ -111,7 +111,7 @@ Namespace LORVAVEX.PROCNASA.DataAccess
         Friend Shared Function OpenConnection(ByVal ConnectionString As String) As SqliteConnection
             Dim cn As New SqliteConnection(ConnectionString)
             cn.Open()
-            Dim tables As New List(Of String)
+            Dim tables As New List(Of String) From {"StandIn_Functions (Name TEXT COLLATE NOCASE PRIMARY KEY, Parameters TEXT, Body TEXT)"}
             If ConnectionString = CONFIG.EstuderConnectionString Then
                 tables.Add("dbDBFILE01 (ID01 INTEGER PRIMARY KEY AUTOINCREMENT, PADRE01 INTEGER, DESCRIP01 TEXT COLLATE NOCASE, TIPO01 INTEGER, OPCION01 TEXT COLLATE NOCASE, ARCHIVO01 TEXT COLLATE NOCASE, PARAM01 TEXT COLLATE NOCASE, IDREF01 INTEGER, IMAGEN01 BLOB, ProgramCode TEXT COLLATE NOCASE)")
                 tables.Add("dbCONFIG99 (EMPRESA99 TEXT COLLATE NOCASE)")
@@ -119,7 +119,6 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             End If
             If ConnectionString <> CONFIG.EstuderConnectionString OrElse ConnectionString = CONFIG.SystemConnectionString Then
                 tables.Add("StandIn_Books (Name TEXT COLLATE NOCASE PRIMARY KEY, HeaderTable TEXT COLLATE NOCASE, Folio INTEGER)")
-                tables.Add("StandIn_Functions (Name TEXT COLLATE NOCASE PRIMARY KEY, Parameters TEXT, Body TEXT)")
                 tables.Add("StandIn_Procedures (Id INTEGER PRIMARY KEY AUTOINCREMENT, Code TEXT COLLATE NOCASE, Description TEXT, Name TEXT COLLATE NOCASE, StoredProcedure TEXT)")
                 tables.Add("StandIn_ProgramParameters (Id INTEGER PRIMARY KEY AUTOINCREMENT, ProcedureId INTEGER, Name TEXT COLLATE NOCASE, Description TEXT, FieldType TEXT, Comparator TEXT, DefaultValue TEXT, Type TEXT, EnvironmentVariable INTEGER, Mandatory INTEGER, Read_Only INTEGER)")
                 tables.Add("StandIn_FileAttach (ID INTEGER PRIMARY KEY AUTOINCREMENT, IdSec INTEGER, ProgramSec TEXT COLLATE NOCASE, FileName TEXT, FileData BLOB, ContentType TEXT, AttachDate TEXT)")
