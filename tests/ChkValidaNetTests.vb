@@ -57,6 +57,7 @@ Public Class ChkValidaNetTests
         Assert.NotEqual("", Functions.GetHeaderTableName("DIGITAL_Documentos"))
         Dim procedure = Assert.Single(New CLS_ProceduresDbBAL().GetEntityLists("ValInterna"))
         Assert.Equal("MetodoDePago", procedure.Name)
+        Assert.Equal({"@NUMDOC", "@VAL"}, New CLS_ProgramParametersBAL().GetEntityObjectsList(1).Select(Function(p) p.Name))
         Assert.True(SqlHelper.StoreProcedureExists("fGetNumericValueString"))
     End Sub
 

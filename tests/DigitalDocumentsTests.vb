@@ -22,7 +22,8 @@ Public Class DigitalDocumentsTests
 
     Private Function NewDocument(ByVal NoControl As String, ByVal FileName As String, ByVal Size As Integer) As CLS_DigitalDocumentsInfo
         Dim info As New CLS_DigitalDocumentsInfo With {.ClavePropietario = "PROV1", .NoControl = NoControl, .ClavePadre = "FactRecibidas", .ClaveDocto = "FAC", .FileFullName = Db.NewFile(FileName, Size)}
-        Documents.Insert(info)
+        Dim id = Documents.Insert(info)
+        Assert.Equal(info.Id, id)
         Return info
     End Function
 
