@@ -7,24 +7,19 @@ Namespace DataLayer
 	''' Acceso a datos del book de configuracion del digitalizador.
 	''' </summary>
 	Public Class CLS_DigitalConfigDAL
-		Inherits CoreFoundation.CLS_BaseDataObject
-
-		Public Const BookName As String = "Digital_Config"
-
 		''' <summary>
 		''' Reads the first live row of the configuration book. Returns Nothing when the book has
 		''' no live row, and throws when it has no header table.
 		''' </summary>
 		Public Shared Function GetEntityObject() As CLS_DigitalConfigInfo
 			Try
-				Dim dal As New CLS_DigitalConfigDAL
-				Dim book As New CLS_MAESTRA() With {.ConnectionString = dal.ConnectionString}
-				Dim headerTable = book.GetHeaderTableName(BookName)
+				Dim book As New CLS_MAESTRA()
+				Dim headerTable = book.GetHeaderTableName(BusinessLayer.CLS_DigitalConfigBAL.BookName)
 				If String.IsNullOrEmpty(headerTable) Then
-					Throw New Exception($"No encontré la tabla de encabezado del book {BookName}")
+					Throw New Exception($"No encontré la tabla de encabezado del book {BusinessLayer.CLS_DigitalConfigBAL.BookName}")
 				End If
 				Dim strSql As String = $"select * from {headerTable} where num_doc > 0 order by num_doc;"
-				Dim dtData = SqlHelper.ExecuteDatatable(strSql, dal.ConnectionString)
+				Dim dtData = SqlHelper.ExecuteDatatable(strSql, book.ConnectionString)
 				If dtData Is Nothing OrElse dtData.Rows.Count = 0 Then Return Nothing
 				Dim row As DataRow = dtData.Rows(0)
 				Dim ret As New CLS_DigitalConfigInfo

@@ -52,7 +52,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
         End Function
 
         Friend Shared Function GetHeaderTableName(ByVal BookName As String, ByVal ConnectionString As String) As String
-            Dim dt = Query("select HeaderTable from StandIn_Books where Name = @Name", ConnectionString, {"@Name"}, {BookName})
+            Dim dt = SqlHelper.Query("select HeaderTable from StandIn_Books where Name = @Name", ConnectionString, {"@Name"}, {BookName})
             Return If(dt.Rows.Count > 0, dt.Rows(0)(0).ToString(), "")
         End Function
 
@@ -63,7 +63,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
         ''' <summary>Adds a row under the book's next folio and returns that NUM_DOC. The stand-in's books have no detail rows.</summary>
         Public Shared Function InsertinBook(ByVal BookName As String, ByVal FieldValues As List(Of CLS_FieldValues), ByVal Details As Object, ByVal ConnectionString As String) As Integer
             Dim table = HeaderTableOf(BookName, ConnectionString)
-            Dim folio = CInt(Query("update StandIn_Books set Folio = Folio + 1 where Name = @Name returning Folio - 1", ConnectionString, {"@Name"}, {BookName}).Rows(0)(0))
+            Dim folio = CInt(SqlHelper.Query("update StandIn_Books set Folio = Folio + 1 where Name = @Name returning Folio - 1", ConnectionString, {"@Name"}, {BookName}).Rows(0)(0))
             Dim names As New List(Of String) From {"NUM_DOC", "FHA_ALTA", "FHA_CAMBIO", "USUARIO", "ULTIMOUSR"}
             Dim values As New List(Of Object) From {folio, Now, Now, gUsuario.Login, gUsuario.Login}
             For Each field In FieldValues.Where(Function(f) f.FieldType <> ModEnums.FieldType.KEY)
@@ -98,10 +98,6 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
             Return table
         End Function
 
-        Friend Shared Function Query(ByVal Sql As String, ByVal ConnectionString As String, ByVal Fields As String(), ByVal Values As Object()) As DataTable
-            Return CType(SqlHelper.Run(Sql, ConnectionString, Fields, Values, True), DataTable)
-        End Function
-
         ''' <summary>Creates the book's header table and registers it, or adds the fields it lacks.</summary>
         Friend Shared Function CreateOrUpdateBook(ByVal Book As BusinessLayer.CLS_BookStructure, ByVal ConnectionString As String) As Boolean
             Dim table = GetHeaderTableName(Book.BookInfo.Name, ConnectionString)
@@ -114,7 +110,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
                 SqlHelper.Run("insert into StandIn_Books (Name, HeaderTable, Folio) values (@Name, @Table, @Folio)", ConnectionString, {"@Name", "@Table", "@Folio"}, {Book.BookInfo.Name, table, Math.Max(Book.BookInfo.InitialFolio, 1)}, False)
                 Return True
             End If
-            Dim existing = Query($"select name from pragma_table_info('{table}')", ConnectionString, Nothing, Nothing).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString().ToUpper()).ToList()
+            Dim existing = SqlHelper.Query($"select name from pragma_table_info('{table}')", ConnectionString, Nothing, Nothing).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString().ToUpper()).ToList()
             For Each column In columns.Where(Function(c) Not existing.Contains(c.Substring(1, c.IndexOf("]"c) - 1).ToUpper()))
                 SqlHelper.Run($"alter table [{table}] add {column}", ConnectionString, Nothing, Nothing, False)
             Next
@@ -220,7 +216,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
     ''' <summary>Files attached to a program's record, kept in StandIn_FileAttach.</summary>
     Public Class CLS_FileAttach
         Public Function SimpleHelpFindBy(ByVal Info As CLS_FileAttachInfo) As List(Of CLS_FileAttachInfo)
-            Dim dt = eBook.DataLayer.Functions.Query("select * from StandIn_FileAttach where IdSec = @IdSec and ProgramSec = @ProgramSec order by ID", CONFIG.SystemConnectionString, {"@IdSec", "@ProgramSec"}, {Info.IdSec, Info.ProgramSec})
+            Dim dt = SqlHelper.Query("select * from StandIn_FileAttach where IdSec = @IdSec and ProgramSec = @ProgramSec order by ID", CONFIG.SystemConnectionString, {"@IdSec", "@ProgramSec"}, {Info.IdSec, Info.ProgramSec})
             Return dt.Rows.Cast(Of DataRow).Select(Function(r) New CLS_FileAttachInfo With {.ID = CInt(r("ID")), .IdSec = CInt(r("IdSec")), .ProgramSec = r("ProgramSec").ToString(), .FileName = r("FileName").ToString(), .FileData = TryCast(r("FileData"), Byte()), .ContentType = r("ContentType").ToString(), .AttachDate = CDate(r("AttachDate"))}).ToList()
         End Function
 
@@ -229,7 +225,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         End Sub
 
         Public Function Save(ByVal Info As CLS_FileAttachInfo) As Integer
-            Dim dt = eBook.DataLayer.Functions.Query("insert into StandIn_FileAttach (IdSec, ProgramSec, FileName, FileData, ContentType, AttachDate) values (@IdSec, @ProgramSec, @FileName, @FileData, @ContentType, @AttachDate) returning ID", CONFIG.SystemConnectionString,
+            Dim dt = SqlHelper.Query("insert into StandIn_FileAttach (IdSec, ProgramSec, FileName, FileData, ContentType, AttachDate) values (@IdSec, @ProgramSec, @FileName, @FileData, @ContentType, @AttachDate) returning ID", CONFIG.SystemConnectionString,
                 {"@IdSec", "@ProgramSec", "@FileName", "@FileData", "@ContentType", "@AttachDate"}, {Info.IdSec, Info.ProgramSec, Info.FileName, Info.FileData, Info.ContentType, Info.AttachDate})
             Return CInt(dt.Rows(0)(0))
         End Function
@@ -290,7 +286,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
         End Function
 
         Public Function Save(ByVal Info As CLS_ProceduresDbInfo) As Integer
-            Dim dt = eBook.DataLayer.Functions.Query("insert into StandIn_Procedures (Code, Description, Name, StoredProcedure) values (@Code, @Description, @Name, @StoredProcedure) returning Id", CONFIG.SystemConnectionString,
+            Dim dt = SqlHelper.Query("insert into StandIn_Procedures (Code, Description, Name, StoredProcedure) values (@Code, @Description, @Name, @StoredProcedure) returning Id", CONFIG.SystemConnectionString,
                 {"@Code", "@Description", "@Name", "@StoredProcedure"}, {Info.Code, Info.Description, Info.Name, Info.StoredProcedure})
             Return CInt(dt.Rows(0)(0))
         End Function
@@ -301,7 +297,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
         End Sub
 
         Private Shared Function Find(ByVal Where As String, ByVal Value As Object) As List(Of CLS_ProceduresDbInfo)
-            Dim dt = eBook.DataLayer.Functions.Query("select * from StandIn_Procedures where " & Where & " order by Id", CONFIG.SystemConnectionString, {"@p"}, {Value})
+            Dim dt = SqlHelper.Query("select * from StandIn_Procedures where " & Where & " order by Id", CONFIG.SystemConnectionString, {"@p"}, {Value})
             Return dt.Rows.Cast(Of DataRow).Select(Function(r) New CLS_ProceduresDbInfo With {.Code = r("Code").ToString(), .Description = r("Description").ToString(), .Name = r("Name").ToString(), .StoredProcedure = r("StoredProcedure").ToString()}).ToList()
         End Function
     End Class
@@ -311,13 +307,13 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
         Public Function Save(ByVal Info As CLS_ProgramParametersInfo) As Integer
             Dim names = {"ProcedureId", "Name", "Description", "FieldType", "Comparator", "DefaultValue", "Type", "EnvironmentVariable", "Mandatory", "Read_Only"}
             Dim values As Object() = {Info.ProcedureId, Info.Name, Info.Description, Info.FieldType, Info.Comparator, Info.DefaultValue, Info.Type, Info.EnvironmentVariable, Info.Mandatory, Info.Read_Only}
-            Dim dt = eBook.DataLayer.Functions.Query($"insert into StandIn_ProgramParameters ({String.Join(", ", names)}) values (@{String.Join(", @", names)}) returning Id", CONFIG.SystemConnectionString, names.Select(Function(n) "@" & n).ToArray(), values)
+            Dim dt = SqlHelper.Query($"insert into StandIn_ProgramParameters ({String.Join(", ", names)}) values (@{String.Join(", @", names)}) returning Id", CONFIG.SystemConnectionString, names.Select(Function(n) "@" & n).ToArray(), values)
             Return CInt(dt.Rows(0)(0))
         End Function
 
         ''' <summary>The parameters of the procedure with this Id.</summary>
         Public Function GetEntityObjectsList(ByVal Id As Integer) As List(Of CLS_ProgramParametersInfo)
-            Dim dt = eBook.DataLayer.Functions.Query("select * from StandIn_ProgramParameters where ProcedureId = @Id order by Id", CONFIG.SystemConnectionString, {"@Id"}, {Id})
+            Dim dt = SqlHelper.Query("select * from StandIn_ProgramParameters where ProcedureId = @Id order by Id", CONFIG.SystemConnectionString, {"@Id"}, {Id})
             Return dt.Rows.Cast(Of DataRow).Select(Function(r) New CLS_ProgramParametersInfo With {.ProcedureId = CInt(r("ProcedureId")), .Name = r("Name").ToString(), .Description = r("Description").ToString(), .FieldType = r("FieldType").ToString(), .Comparator = r("Comparator").ToString(), .DefaultValue = r("DefaultValue").ToString(), .Type = r("Type").ToString(), .EnvironmentVariable = CInt(r("EnvironmentVariable")), .Mandatory = CBool(r("Mandatory")), .Read_Only = CBool(r("Read_Only"))}).ToList()
         End Function
     End Class

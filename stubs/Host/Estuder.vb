@@ -57,7 +57,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer
         End Function
 
         Friend Shared Function Query(ByVal Sql As String, ByVal Fields As String(), ByVal Values As Object()) As DataTable
-            Return CType(SqlHelper.Run(Sql, CONFIG.EstuderConnectionString, Fields, Values, True), DataTable)
+            Return SqlHelper.Query(Sql, CONFIG.EstuderConnectionString, Fields, Values)
         End Function
     End Class
 

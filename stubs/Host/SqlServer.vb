@@ -104,8 +104,11 @@ Namespace LORVAVEX.PROCNASA.DataAccess
 
         ''' <summary>Whether a function or procedure of that name is defined in the system database.</summary>
         Public Shared Function StoreProcedureExists(ByVal Name As String) As Boolean
-            Dim dt = CType(Run("select Name from StandIn_Functions where Name = @Name", CONFIG.SystemConnectionString, {"@Name"}, {Name}, True), DataTable)
-            Return dt.Rows.Count > 0
+            Return Query("select Name from StandIn_Functions where Name = @Name", CONFIG.SystemConnectionString, {"@Name"}, {Name}).Rows.Count > 0
+        End Function
+
+        Friend Shared Function Query(ByVal Sql As String, ByVal ConnectionString As String, ByVal Fields As String(), ByVal Values As Object()) As DataTable
+            Return CType(Run(Sql, ConnectionString, Fields, Values, True), DataTable)
         End Function
 
         Friend Shared Function OpenConnection(ByVal ConnectionString As String) As SqliteConnection
@@ -403,7 +406,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation
         End Function
 
         Public Function ExecuteDatatable(ByVal Sql As String, ByVal Fields As String(), ByVal Values As Object()) As DataTable
-            Return CType(PROCNASA.DataAccess.SqlHelper.Run(Sql, ConnectionString, Fields, Values, True), DataTable)
+            Return PROCNASA.DataAccess.SqlHelper.Query(Sql, ConnectionString, Fields, Values)
         End Function
     End Class
 End Namespace
