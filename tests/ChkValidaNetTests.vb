@@ -85,10 +85,19 @@ Public Class ChkValidaNetTests
         Environment.CurrentDirectory = Db.Folder
         Dim ex = Assert.Throws(Of Exception)(Function() Satellite.ExecuteAssemblyBookStructure())
         Assert.StartsWith("CLS_ChkValidaNet.ExecuteAssemblyBookStructure: ", ex.Message)
-        Assert.Contains("Win32OpenSSL_Light-0_9_8i.exe", ex.Message)
+        Assert.Contains("vcredist_x86.exe", ex.Message)
         Assert.Empty(Estuder("select * from dbDBFILE01").Rows)
         Assert.Empty(Estuder("select * from RibbonConfiguration").Rows)
         Assert.DoesNotContain("BackupFrecuency", Estuder("select * from dbCONFIG99").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal("", Functions.GetHeaderTableName("DIGITAL_Documentos"))
+    End Sub
+
+    <Fact>
+    Public Sub SetupThatCannotSaveTheValidationParametersRollsBack()
+        ' A parameters table without the columns that Save writes.
+        SqlHelper.ExecuteNonQuery("drop table StandIn_ProgramParameters" & vbLf & "create table StandIn_ProgramParameters (Id INTEGER PRIMARY KEY, ProcedureId INTEGER)", CONFIG.SystemConnectionString)
+        Dim ex = Assert.Throws(Of Exception)(Function() Satellite.ExecuteAssemblyBookStructure())
+        Assert.Contains("ValInterna", ex.Message)
+        Assert.Empty(New CLS_ProceduresDbBAL().GetEntityLists("ValInterna"))
     End Sub
 End Class

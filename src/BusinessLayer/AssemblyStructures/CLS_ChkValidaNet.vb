@@ -558,7 +558,7 @@ Public Class CLS_ChkValidaNet
         Try
             Dim StartInfo As ProcessStartInfo
             ' Relative file names are resolved against the process's current directory.
-            If File.Exists(OpenSSLInstaller) Then
+            If File.Exists(InstallerFullPath) Then
                 Using oProcess As Process = New Process()
                     StartInfo = New ProcessStartInfo(InstallerFullPath, Parameters)
                     oProcess.StartInfo = StartInfo
@@ -567,7 +567,7 @@ Public Class CLS_ChkValidaNet
                     oProcess.WaitForExit()
                 End Using
             Else
-                Throw New Exception(String.Format("No fue posible encontrar el instalador del open SSL {0}", OpenSSLInstaller))
+                Throw New Exception(String.Format("No fue posible encontrar el instalador del open SSL {0}", InstallerFullPath))
             End If
         Catch ex As Exception
             Dim mMessage As String = String.Format("CLS_eFacturacion.InstallerFullPath: {0}", ex.Message)
@@ -694,7 +694,7 @@ Public Class CLS_ChkValidaNet
             End If
 
         Catch ex As Exception
-
+            Throw New Exception(String.Format("ValInterna: {0}", ex.Message))
         End Try
 
     End Sub
