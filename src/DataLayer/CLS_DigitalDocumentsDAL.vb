@@ -169,7 +169,7 @@ Namespace DataLayer
                         FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("NoRemision", .NoRemision, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUM))
                         FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("ClavePadre", .ClavePadre, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.STR))
                         FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("ClaveDocto", .ClaveDocto, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.STR))
-                        FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("FileFullName", .FileFullName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUM))
+                        FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("FileFullName", .FileFullName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.STR))
                     End With
 
                     ' InsertinBook returns the key generated for the new header row.
@@ -213,7 +213,7 @@ Namespace DataLayer
                         FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("NoRemision", .NoRemision, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUM))
                         FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("ClavePadre", .ClavePadre, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.STR))
                         FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("ClaveDocto", .ClaveDocto, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.STR))
-                        FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("FileFullName", .FileFullName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUM))
+                        FieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("FileFullName", .FileFullName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.STR))
 
                         Return CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(BookName,
                                                                   FieldValues,
@@ -318,6 +318,7 @@ Namespace DataLayer
                         ' 3145728 bytes is 3 × 1024 × 1024, the 3 MB limit named in the message.
                         ' The file has already been read when this check runs.
                         If FS.Length > 3145728 Then
+                            FS.Close()
                             Throw New Exception("El archivo no puede ser mayor a 3 MB")
                         End If
                         AttachInfo.FileName = fi.Name

@@ -660,6 +660,8 @@ Namespace BusinessLayer.AssemblyStructures
                         .Name = "DIGITAL_Notes"
                         .Description = "Notas de Documentos"
                         .Status = CLS_BookInfo.eStatus.Active
+                        .IsForModule = True
+                        .ModuleName = My.Resources.AssemblyName
                     End With
 
 
