@@ -146,7 +146,7 @@ Public Class CLS_ChkValidaNet
             Dim mConfigurarFormularioBAL As New CLS_Configurar_Formulario_BAL
             mConfigurarFormularioBAL.InstallDefaultValues()
             Dim oComprobanteBAL As New CLS_ComprobanteBAL
-            Dim tipo As Integer = mConfigurarFormularioBAL.ValidarTipoBusquedaDefaultRecibidos()
+            mConfigurarFormularioBAL.ValidarTipoBusquedaDefaultRecibidos()
 
             'Cargando Recursos para el reporte de Pagos Recibidos
             Dim oPagosRecibidosBAL As New CLS_RecepcionPagosBAL
@@ -262,8 +262,8 @@ Public Class CLS_ChkValidaNet
             Dim mPrintTemplateBAL As New CLS_PrintTemplateBAL
             mCLSBookStructureList.Add(mPrintTemplateBAL.GetPrintTemplatesBookStructure(_AssemblyName))
             '*** Libro --> PrintRules
-            Dim mPrinRuleBAL As New CLS_PrintRuleBAL
-            mCLSBookStructureList.Add(mPrinRuleBAL.GetPrintRulesBookStructure(_AssemblyName))
+            Dim mPrintRuleBAL As New CLS_PrintRuleBAL
+            mCLSBookStructureList.Add(mPrintRuleBAL.GetPrintRulesBookStructure(_AssemblyName))
             '*** Libro --> Configuración
             Dim mConfigBAL As New CLS_ConfiguracionBAL
             mCLSBookStructureList.Add(mConfigBAL.GetBookStructure(_AssemblyName))
@@ -307,8 +307,8 @@ Public Class CLS_ChkValidaNet
             Dim mBitacoraCFDIBAL As New Facturak.BusinessLayer.Clientes.ValroNor.CLS_Bitacora_CFDI_BAL
             mCLSBookStructureList.Add(mBitacoraCFDIBAL.GetBookStructure(_AssemblyName))
             '*** Libro --> Bitacora de Estatus Pagado
-            Dim emEstatusPagado As New ClS_EstatusPagadoBAL
-            mCLSBookStructureList.Add(emEstatusPagado.GetEstatusPagadoBookStructure(_AssemblyName))
+            Dim mEstatusPagado As New ClS_EstatusPagadoBAL
+            mCLSBookStructureList.Add(mEstatusPagado.GetEstatusPagadoBookStructure(_AssemblyName))
             '*** Libro --> Historial de Estatus Pagado
             Dim mHistorialEstatusPagado As New CLS_HistorialEstatusPagadoBAL
             mCLSBookStructureList.Add(mHistorialEstatusPagado.GetBookStructure(_AssemblyName))
@@ -413,14 +413,14 @@ Public Class CLS_ChkValidaNet
     ''' <remarks></remarks>
     Private Sub RequiredColumns()
         Try
-            Dim mSqlsSentence As String
+            Dim mSqlSentence As String
             ' The column is added only when sys.columns shows it missing. NOT NULL with DEFAULT(1)
             ' gives existing dbCONFIG99 rows the value 1.
-            mSqlsSentence = "IF NOT EXISTS(SELECT 1 FROM sys.columns WHERE Name = N'BackupFrecuency'" & _
+            mSqlSentence = "IF NOT EXISTS(SELECT 1 FROM sys.columns WHERE Name = N'BackupFrecuency'" & _
                             " AND Object_ID = Object_ID(N'dbCONFIG99')) BEGIN ALTER TABLE[dbCONFIG99]" & _
                             " ADD[BackupFrecuency] INT NOT NULL DEFAULT(1) END"
             ' This runs on the Estuder connection string, not through the CHKConnections holder.
-            DataAccess.SqlHelper.ExecuteNonQuery(mSqlsSentence, PROCNASA.[GLOBAL].CONFIG.EstuderConnectionString)
+            DataAccess.SqlHelper.ExecuteNonQuery(mSqlSentence, PROCNASA.[GLOBAL].CONFIG.EstuderConnectionString)
         Catch ex As Exception
             Throw New Exception(String.Format("RequiredColumns: {0}", ex.Message))
         End Try
@@ -444,7 +444,7 @@ Public Class CLS_ChkValidaNet
 
                 ' Menu principal
                 '===================================================================================
-                Dim mValidaNetBookId As Integer = mMenuBAL.CreateMenuItem(0, _AssemblyName, "", _AssemblyName)
+                Dim mValidaNetMenuId As Integer = mMenuBAL.CreateMenuItem(0, _AssemblyName, "", _AssemblyName)
                 Dim moBookBAL As New CoreFoundation.eBook.BusinessLayer.CLS_Book
                 Dim moReportBAL As New CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL
                 Dim mConfiguracionMasterId As Integer
@@ -454,55 +454,55 @@ Public Class CLS_ChkValidaNet
 
                 'Configuracion
                 '=========================================================================================
-                mConfiguracionMasterId = mMenuBAL.CreateMenuItem(mValidaNetBookId, "Configuración", "", _AssemblyName)
+                mConfiguracionMasterId = mMenuBAL.CreateMenuItem(mValidaNetMenuId, "Configuración", "", _AssemblyName)
 
                 'Inicializar
                 '==================================================
                 mInicializarMasterId = mMenuBAL.CreateMenuItem(mConfiguracionMasterId, "Inicializa el sistema", "", _AssemblyName)
                 ' The parameter string after "&USR &PASS" selects the screen that ValidaNET.exe
                 ' opens. RepairMenu rewrites older values to match the ones used here.
-                mMenuBAL.CreateMenuOption(mInicializarMasterId, "Asistente de Configuracion General", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS ACI", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Configuration_Wizard, Imaging.ImageFormat.Png), "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mInicializarMasterId, "Datos de la Empresa", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS AA", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Company, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mInicializarMasterId, "Asistente de Configuracion General", "", "EXE", mDefaultValidaNETExe, "&USR &PASS ACI", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Configuration_Wizard, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mInicializarMasterId, "Datos de la Empresa", "", "EXE", mDefaultValidaNETExe, "&USR &PASS AA", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Company, Imaging.ImageFormat.Png), "", _AssemblyName)
                 ''Informacion Basica
                 ''===================================================
                 mBasicaMasterId = mMenuBAL.CreateMenuItem(mConfiguracionMasterId, "Basica", "", _AssemblyName)
                 ' RepairMenu converts existing "AAK" entries to this "AAK1" value.
-                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Configuracion General", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS AAK1", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Configuration_Wizard, Imaging.ImageFormat.Png), "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Datos de la Empresa", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS AA", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Company, Imaging.ImageFormat.Png), "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Plantillas de Email", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS AF", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.email_templates, Imaging.ImageFormat.Png), "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Formatos de Impresión", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS AG", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Print_Formats, Imaging.ImageFormat.Png), "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Conf. Ventana Facturas Recibidas", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS CFR", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Window_Configuration, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Configuracion General", "", "EXE", mDefaultValidaNETExe, "&USR &PASS AAK1", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Configuration_Wizard, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Datos de la Empresa", "", "EXE", mDefaultValidaNETExe, "&USR &PASS AA", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Company, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Plantillas de Email", "", "EXE", mDefaultValidaNETExe, "&USR &PASS AF", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.email_templates, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Formatos de Impresión", "", "EXE", mDefaultValidaNETExe, "&USR &PASS AG", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Print_Formats, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mBasicaMasterId, "Conf. Ventana Facturas Recibidas", "", "EXE", mDefaultValidaNETExe, "&USR &PASS CFR", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Window_Configuration, Imaging.ImageFormat.Png), "", _AssemblyName)
                 ''Informacion Avanzada
                 ''===================================================
                 mAvanzadaMasterId = mMenuBAL.CreateMenuItem(mConfiguracionMasterId, "Avanzada", "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mAvanzadaMasterId, "Reglas de impresión", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS AAJ", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Print_Formats, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mAvanzadaMasterId, "Reglas de impresión", "", "EXE", mDefaultValidaNETExe, "&USR &PASS AAJ", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Print_Formats, Imaging.ImageFormat.Png), "", _AssemblyName)
 
 
                 ''Operacion
                 ''==========================================================================
-                Dim mOperacionMasterId As Integer = mMenuBAL.CreateMenuItem(mValidaNetBookId, "Operacion", "", _AssemblyName)
+                Dim mOperacionMasterId As Integer = mMenuBAL.CreateMenuItem(mValidaNetMenuId, "Operacion", "", _AssemblyName)
 
                 Dim mIntegradorEconta As New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_IntegradorConfigBAL
                 ' The Proveedores option is of type INTEGRADOR, so it takes this integrator Id,
                 ' found by name, instead of an executable.
-                Dim mReportIntegradoresId As Integer = mIntegradorEconta.GetId("eIntegradorProveedores")
+                Dim mIntegradorProveedoresId As Integer = mIntegradorEconta.GetId("eIntegradorProveedores")
                 Dim mProvOperacionDiariaId As Integer = mMenuBAL.CreateMenuItem(mOperacionMasterId, "Diaria", "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mProvOperacionDiariaId, "Proveedores.", "", "INTEGRADOR", mReportIntegradoresId, LORVAVEX.PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Suppliers, Imaging.ImageFormat.Png), "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mProvOperacionDiariaId, "Importación de Facturas", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS CDA 1", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.document_import, Imaging.ImageFormat.Png), "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mProvOperacionDiariaId, "Facturas Recibidas", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS CEA", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.folder_documents, Imaging.ImageFormat.Png), "", _AssemblyName)
-                mMenuBAL.CreateMenuOption(mProvOperacionDiariaId, "Descarga de certificados", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS DH", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Download_certificates, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mProvOperacionDiariaId, "Proveedores.", "", "INTEGRADOR", mIntegradorProveedoresId, LORVAVEX.PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Suppliers, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mProvOperacionDiariaId, "Importación de Facturas", "", "EXE", mDefaultValidaNETExe, "&USR &PASS CDA 1", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.document_import, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mProvOperacionDiariaId, "Facturas Recibidas", "", "EXE", mDefaultValidaNETExe, "&USR &PASS CEA", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.folder_documents, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mProvOperacionDiariaId, "Descarga de certificados", "", "EXE", mDefaultValidaNETExe, "&USR &PASS DH", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Download_certificates, Imaging.ImageFormat.Png), "", _AssemblyName)
 
                 ''Reportes
                 ''========================================================
-                Dim mBookReportsMasterId As Integer = mMenuBAL.CreateMenuItem(mValidaNetBookId, "Reportes", "", _AssemblyName)
+                Dim mReportesMasterId As Integer = mMenuBAL.CreateMenuItem(mValidaNetMenuId, "Reportes", "", _AssemblyName)
                 ' Report options take the report Id, looked up by its code, instead of an
                 ' executable.
-                Dim mProvReportesImportacionesId As Integer = mMenuBAL.CreateMenuOption(mBookReportsMasterId, "Importaciones Realizadas", "", "REPORTE", moReportBAL.GetId("ReporteDeImportacion"), LORVAVEX.PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.document_import, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mReportesMasterId, "Importaciones Realizadas", "", "REPORTE", moReportBAL.GetId("ReporteDeImportacion"), LORVAVEX.PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.document_import, Imaging.ImageFormat.Png), "", _AssemblyName)
                 ''Procesos
                 ''=======================================================
-                Dim mProvProcesoMasterId As Integer = mMenuBAL.CreateMenuItem(mValidaNetBookId, "Procesos", "", _AssemblyName)
+                Dim mProvProcesoMasterId As Integer = mMenuBAL.CreateMenuItem(mValidaNetMenuId, "Procesos", "", _AssemblyName)
                 ' RepairMenu converts existing "DC" entries to this "DCV" value.
-                mMenuBAL.CreateMenuOption(mProvProcesoMasterId, "Verificación de tablas", "", "EXE", String.Format("{0}", mDefaultValidaNETExe), "&USR &PASS DCV", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Verification, Imaging.ImageFormat.Png), "", _AssemblyName)
+                mMenuBAL.CreateMenuOption(mProvProcesoMasterId, "Verificación de tablas", "", "EXE", mDefaultValidaNETExe, "&USR &PASS DCV", PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.Verification, Imaging.ImageFormat.Png), "", _AssemblyName)
 
             End If
             ' This runs on every setup, even when the menu already existed, so older entries are

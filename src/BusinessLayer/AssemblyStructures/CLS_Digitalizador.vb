@@ -770,7 +770,7 @@ Namespace BusinessLayer.AssemblyStructures
         Public Sub AlterTableDocumentos()
             Try
 
-                Dim bLDT As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA
+                Dim book As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA
 
                 Dim fileSize = "FileSize"
                 Dim fileSizeType = "float"
@@ -781,7 +781,7 @@ Namespace BusinessLayer.AssemblyStructures
 
                 ' The physical table name comes from the data layer rather than the book name. It
                 ' is placed into the SQL text exactly as returned.
-                Dim TableName = bLDT.GetHeaderTableName("Digital_Documentos")
+                Dim TableName = book.GetHeaderTableName("Digital_Documentos")
 
                 Dim strBuilder As New StringBuilder()
 
