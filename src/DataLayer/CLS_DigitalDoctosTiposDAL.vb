@@ -43,7 +43,7 @@ Public Class CLS_DigitalDoctosTiposDAL
             Dim headerTable = book.GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(headerTable) Then
                 ' Define la instruccion para buscar los datos del encabezado
-                Dim strSql As String = String.Format("Select * From {0} Where num_doc = {1}", headerTable, Id.ToString())
+                Dim strSql As String = String.Format("Select * From {0} Where num_doc = {1}", headerTable, Id)
                 ' Lee los datos del encabezado
                 Dim dtData = SqlHelper.ExecuteDatatable(strSql, ConnectionString)
                 ' No row for the number returns Nothing, while a missing header table throws.
@@ -195,9 +195,7 @@ Public Class CLS_DigitalDoctosTiposDAL
                 ' Uses the same num_doc > 0 filter as FindBy but no Order by, so row order is
                 ' whatever the database returns.
                 Dim strSql As String = $"select * from {headerTable} where num_doc > 0;"
-                Dim dtTipos = SqlHelper.ExecuteDatatable(strSql, ConnectionString)
-
-                Return dtTipos
+                Return SqlHelper.ExecuteDatatable(strSql, ConnectionString)
             Else
                 Throw New Exception($"No encontré la tabla de encabezado del book {BookName}")
             End If

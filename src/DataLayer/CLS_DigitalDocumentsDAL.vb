@@ -83,7 +83,6 @@ Namespace DataLayer
             Dim FindResults As List(Of Satelites.ValidaNET.EntityObjects.CLS_DigitalDocumentsInfo) = Nothing
             Try
                 If Additional IsNot Nothing Then
-                    Dim BD As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                     Dim HeadTableName As String = Functions.GetHeaderTableName(BookName)
                     If Not String.IsNullOrEmpty(HeadTableName) Then
                         Dim Default_EntityObject As New Satelites.ValidaNET.EntityObjects.CLS_DigitalDocumentsInfo
@@ -243,14 +242,14 @@ Namespace DataLayer
                 Dim HeadTableName As String = BD.GetHeaderTableName(BookName)
                 Dim Fis As New IO.FileStream(DocumentInfo.FileFullName, IO.FileMode.Open, IO.FileAccess.Read)
                 Dim FileData(CInt(Fis.Length) - 1) As Byte
-                Dim did As Integer = Fis.Read(FileData, 0, FileData.Length)
+                Fis.Read(FileData, 0, FileData.Length)
                 Fis.Close()
                 ' The row is chosen by the ID already assigned in Insert. The value goes in
                 ' through the @FileData parameter given below.
-                Dim sql As String = String.Format("update {0} set {1}=@{1} where (num_doc={2})", HeadTableName, "FileData", DocumentInfo.ID.ToString)
+                Dim sql As String = String.Format("update {0} set {1}=@{1} where (num_doc={2})", HeadTableName, "FileData", DocumentInfo.ID)
                 Dim fields As String() = New String() {"@FileData"}
                 Dim Values As Object() = New Object() {FileData}
-                did = MyBase.ExecuteNonQuery(sql, fields, Values)
+                MyBase.ExecuteNonQuery(sql, fields, Values)
             End If
         End Function
         ''' <summary>
@@ -264,9 +263,7 @@ Namespace DataLayer
                 Dim BD As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 Dim HeadTableName As String = BD.GetHeaderTableName(BookName)
                 Dim SQL As String = String.Format("update {0} set NUM_DOC = NUM_DOC * (-1) where NUM_DOC={1};", HeadTableName, DocumentInfo.ID)
-                Dim Result As Integer = MyBase.ExecuteNonQuery(SQL, Nothing, Nothing)
-
-                Return Result
+                Return MyBase.ExecuteNonQuery(SQL, Nothing, Nothing)
             Catch ex As Exception
                 Dim Msg As String = String.Format("CLS_DigitalDocumentsDAL.Delete: {0}", ex.Message)
                 Throw New Exception(Msg)
@@ -286,9 +283,7 @@ Namespace DataLayer
                 Dim SQL As String = String.Format("update {0} set Observaciones = @Observaciones where NUM_DOC={1};", HeadTableName, DocumentInfo.ID)
                 Dim fields As String() = New String() {"@Observaciones"}
                 Dim Values As Object() = New Object() {DocumentInfo.Observaciones.Trim}
-                Dim Result As Integer = MyBase.ExecuteNonQuery(SQL, fields, Values)
-
-                Return Result
+                Return MyBase.ExecuteNonQuery(SQL, fields, Values)
             Catch ex As Exception
                 Dim Msg As String = String.Format("CLS_DigitalDocumentsDAL.AddComment: {0}", ex.Message)
                 Throw New Exception(Msg)
@@ -339,7 +334,6 @@ Namespace DataLayer
                             Return Id
                         End If
                     End If
-                Else
                 End If
             Catch ex As Exception
                 Dim Msg As String = String.Format("CLS_DigitalDocumentsDAL.Attachfile: {0}", ex.Message)
@@ -356,7 +350,6 @@ Namespace DataLayer
         ''' </summary>
         Public Function GetDigitalDocumentsList(ByVal ClavePropietario As String, ByVal NoControl As String, ByVal ClavePadre As String) As DataTable
             Try
-                Dim BD As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 Dim HeadTableName As String = Functions.GetHeaderTableName(BookName)
                 Dim HeadTableNameDocTipos As String = Functions.GetHeaderTableName("Digital_DoctosTipos")
                 Dim HeadTableNameNotas As String = Functions.GetHeaderTableName("Digital_Notes")
@@ -379,8 +372,7 @@ Namespace DataLayer
                 SQL += " AND a.ClavePadre = '" + Replace(ClavePadre, "'", "''") + "'"
                 SQL += " AND a.ClaveDocto IS NOT NULL"
                 SQL += " AND a.num_doc > 0"
-                Dim Data As DataTable = DataAccess.SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
-                Return Data
+                Return DataAccess.SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
             Catch ex As Exception
                 Dim Msg As String = String.Format("CLS_DigitalDocumentsDAL.GetDigitalDocumentsList: {0}", ex.Message)
                 Console.WriteLine(Msg)
@@ -396,7 +388,6 @@ Namespace DataLayer
         ''' </summary>
         Public Function GetDigitalDocumentListByTypeDoc(ByVal ClavePropietario As String, ByVal NoControl As String, ByVal ClavePadre As String) As DataTable
             Try
-                Dim BD As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 Dim HeadTableName As String = Functions.GetHeaderTableName(BookName)
                 Dim HeadTableNameDocTipos As String = Functions.GetHeaderTableName("Digital_DoctosTipos")
 
@@ -411,8 +402,7 @@ Namespace DataLayer
                 SQL += " AND a.ClavePadre = '" + Replace(ClavePadre, "'", "''") + "'"
                 SQL += " AND a.ClaveDocto IS NOT NULL"
                 SQL += " AND a.num_doc > 0"
-                Dim Data As DataTable = DataAccess.SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
-                Return Data
+                Return DataAccess.SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
             Catch ex As Exception
                 Dim Msg As String = String.Format("CLS_DigitalDocumentsDAL.GetDigitalDocumentsList: {0}", ex.Message)
                 Console.WriteLine(Msg)
@@ -435,11 +425,7 @@ Namespace DataLayer
                 If data.Rows.Count > 0 AndAlso Not IsDBNull(data.Rows(0)(campo)) Then
                     Dim pdf() As Byte = CType(data.Rows(0)(campo), Byte())
                     If pdf IsNot Nothing Then
-                        Try
-                            Return pdf
-                        Catch ex As Exception
-                            Dim Result As Object = Nothing
-                        End Try
+                        Return pdf
                     End If
 
                 End If
@@ -456,7 +442,6 @@ Namespace DataLayer
         ''' </summary>
         Public Function GetDigitalDocumentListByTypeDoc(ByVal TypeDocument As String) As DataTable
             Try
-                Dim BD As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 Dim HeadTableName As String = Functions.GetHeaderTableName(BookName)
                 Dim HeadTableNameDocTipos As String = Functions.GetHeaderTableName("Digital_DoctosTipos")
                 Dim ClavePadre As String = "FactRecibidas"
@@ -471,8 +456,7 @@ Namespace DataLayer
                 SQL += " AND a.ClaveDocto = '" + Replace(TypeDocument, "'", "''") + "'"
                 SQL += " AND a.ClaveDocto IS NOT NULL"
                 SQL += " AND a.num_doc > 0"
-                Dim Data As DataTable = DataAccess.SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
-                Return Data
+                Return DataAccess.SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
             Catch ex As Exception
                 Dim Msg As String = String.Format("CLS_DigitalDocumentsDAL.GetDigitalDocumentsList: {0}", ex.Message)
                 Console.WriteLine(Msg)

@@ -29,7 +29,6 @@ Namespace DataLayer
 				Dim sqlSelect As String
 				Dim oEbook As CLS_MAESTRA
 				Dim tableName As String
-				Dim dtHeader As System.Data.DataTable
 				Dim filterClause As String
 				oEbook = New CLS_MAESTRA()
 				oEbook.ConnectionString = MyBase.ConnectionString
@@ -42,8 +41,7 @@ Namespace DataLayer
 					' Only rows with a positive num_doc are returned, together with the owner and
 					' document filter.
 					sqlSelect = String.Format("select * from {0} where (num_doc > 0) and {1};", tableName, filterClause)
-					dtHeader = SqlHelper.ExecuteDatatable(sqlSelect, MyBase.ConnectionString)
-					Return (dtHeader)
+					Return SqlHelper.ExecuteDatatable(sqlSelect, MyBase.ConnectionString)
 				Else
 					' Thrown inside the Try, so the caller receives it again with the method name
 					' prefixed.
@@ -59,12 +57,11 @@ Namespace DataLayer
 		End Function
 
 		''' <summary>
-		''' Returns the count from InsertinBook. Nothing as the argument raises an exception rather
+		''' Returns the new note's NUM_DOC from InsertinBook. Nothing as the argument raises an exception rather
 		''' than returning 0.
 		''' </summary>
 		Public Function AddNote(DigitalDocumentInfo As CLS_DigitalDocumentsInfo) As Integer
 			Dim fieldValues As New List(Of CLS_FieldValues)
-			Dim rowAdded As Integer
 			Try
 				If (DigitalDocumentInfo IsNot Nothing) Then
 					With DigitalDocumentInfo
@@ -73,8 +70,7 @@ Namespace DataLayer
 						fieldValues.Add(New CLS_FieldValues("DocumentoId", CStr(.Id), ModEnums.FieldType.Numero))
 						fieldValues.Add(New CLS_FieldValues("Observaciones", .Observaciones))
 					End With
-					rowAdded = Functions.InsertinBook(BookName, fieldValues)
-					Return (rowAdded)
+					Return Functions.InsertinBook(BookName, fieldValues)
 				Else
 					Throw New Exception("No recibí los parámetros para realizar esta operación.")
 				End If
